@@ -133,6 +133,31 @@ Public Module modTestUI
     End Sub
 #End Region
 
+#Region " 設定ファイル "
+    Private ReadOnly mstrINI As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "INI")
+    Private ReadOnly mdicSaved As New Dictionary(Of String, String)
+
+    ''' <summary>INI の XML の項目を書き換える（subRestoreINI で元に戻す）</summary>
+    Public Sub subSetINI(ByVal strFile As String, ByVal strItem As String, ByVal strValue As String)
+        Dim strPath As String = Path.Combine(mstrINI, strFile)
+        If Not mdicSaved.ContainsKey(strPath) Then mdicSaved(strPath) = File.ReadAllText(strPath)
+        Dim xdoc As XDocument = XDocument.Load(strPath)
+        xdoc.Root.Element(strItem).Value = strValue
+        xdoc.Save(strPath)
+    End Sub
+
+    Public Function fncGetINI(ByVal strFile As String, ByVal strItem As String) As String
+        Return XDocument.Load(Path.Combine(mstrINI, strFile)).Root.Element(strItem).Value
+    End Function
+
+    Public Sub subRestoreINI()
+        For Each kv As KeyValuePair(Of String, String) In mdicSaved
+            File.WriteAllText(kv.Key, kv.Value)
+        Next
+        mdicSaved.Clear()
+    End Sub
+#End Region
+
 #Region " DB "
     Private mcnnTest As OracleConnection
 
