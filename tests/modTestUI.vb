@@ -98,6 +98,32 @@ Public Module modTestUI
     End Sub
 #End Region
 
+#Region " 伝票入力 "
+    ''' <summary>新規伝票のヘッダー（返品・店舗・ブランド）を入力し、伝票日付の Enter で明細へ</summary>
+    Public Sub subNewHeader(ByVal frm As SK0302.frmSK0302, ByVal strTenpo As String, ByVal strSiire As String)
+        frm.cboKUBUN.SelectedIndex = 0
+        subInput(frm.txtTenpo, strTenpo)
+        subInput(frm.txtSiire, strSiire)
+        subKey(frm.txtDDate, Keys.Enter)
+    End Sub
+
+    ''' <summary>明細の現在のセルに入力して Enter（次のセルへ）</summary>
+    Public Sub subCell(ByVal frm As SK0302.frmSK0302, ByVal strText As String)
+        If strText IsNot Nothing Then frm.mrsMEISAI.ActiveCell.Text = strText
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.mrsMEISAI, New Object() {New KeyEventArgs(Keys.Enter)})
+        subPump()
+    End Sub
+
+    ''' <summary>明細１行：JAN、数量（売価・原価・削除はそのまま）</summary>
+    Public Sub subLine(ByVal frm As SK0302.frmSK0302, ByVal strJAN As String, ByVal strKOSU As String)
+        subCell(frm, strJAN)
+        subCell(frm, strKOSU)
+        subCell(frm, Nothing)
+        subCell(frm, Nothing)
+        subCell(frm, Nothing)
+    End Sub
+#End Region
+
 #Region " モーダル画面（メッセージ等）への応答 "
     ''' <summary>表示されたメッセージの本文</summary>
     Public mlstMsg As New List(Of String)

@@ -95,12 +95,16 @@ Namespace GrapeCity.Win.ElTabelle
             End Set
         End Property
 
+        ' 行の増減中（コードから）は編集を始めない
+        Private mblnRowChange As Boolean
+
         ' [機能] マルチロウ数: 増やした行はテンプレートの初期値で埋める
         Public Property MaxMRows As Integer
             Get
                 Return mgrd.RowCount
             End Get
             Set(ByVal value As Integer)
+                mblnRowChange = True
                 Do While mgrd.RowCount > value
                     If mgrd.CurrentCellAddress.Y = mgrd.RowCount - 1 Then subHideEdit()
                     mgrd.Rows.RemoveAt(mgrd.RowCount - 1)
@@ -110,6 +114,7 @@ Namespace GrapeCity.Win.ElTabelle
                     subInitRow(intRow)
                     RaiseEvent MRowInserted(Me, New MRowInsertedEventArgs(intRow))
                 Loop
+                mblnRowChange = False
             End Set
         End Property
 
@@ -284,6 +289,7 @@ Namespace GrapeCity.Win.ElTabelle
         ' [機能] 現在セルが編集可能な文字セルなら編集用テキストを重ねる。EnterEdit を起こす
         Private Sub subShowEdit()
             subHideEdit()
+            If mblnRowChange Then Return
             If mgrd.CurrentCell Is Nothing OrElse menmEdit = EditType.Normal OrElse Not fncCell.CanActivate Then Return
             If fncCell.Kind <> "C" Then
                 mblnSet = True : mtxt.Text = Convert.ToString(mgrd.CurrentCell.Value) : mblnSet = False
