@@ -61,14 +61,15 @@ Namespace cntFkeyPanel
             cntsubFP_Disp(ファンクションキーパネル.表示_引数.Ｆ通常)
         End Sub
 
-        Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        Protected Overrides Sub OnLayout(ByVal e As LayoutEventArgs)
             Dim intW As Integer = (Width - 32) \ 12
 
-            MyBase.OnResize(e)
+            MyBase.OnLayout(e)
+            If mbtnKey(12) Is Nothing Then Exit Sub   '生成中
             mlblMsg.SetBounds(4, 3, Width - 300, 24)
             mpbrBar.SetBounds(Width - 290, 5, 286, 20)
             For intI As Integer = 0 To 11                '4個ずつ区切る
-                mbtnKey(intI + 1).SetBounds(4 + intI * intW + (intI \ 4) * 12, 31, intW - 2, Height - 35)
+                mbtnKey(intI + 1).SetBounds(4 + intI * intW + (intI \ 4) * 12, 31, intW - 2, 52)
             Next
         End Sub
 
