@@ -8,7 +8,8 @@ Public Class frmMCalender
     Public mblnOutFlag As Boolean
     Public mstrOutDate As String = ""
 
-    Private WithEvents mcal As New MonthCalendar With {.MaxSelectionCount = 1, .Location = New Point(8, 8)}
+    'Mono は既定フォント (DejaVu) では日付を描かないため Arial を指定
+    Private WithEvents mcal As New MonthCalendar With {.MaxSelectionCount = 1, .Location = New Point(8, 8), .Font = New Font("Arial", 9.75!)}
     Private mdtLast As Date
 
     Public Sub New()

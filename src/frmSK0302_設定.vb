@@ -4,9 +4,10 @@
 Public Class frmSK0302_設定
     Inherits Form
 
-    Private WithEvents mdgv項目 As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, _
+    Private mdgv項目 As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, _
         .AllowUserToDeleteRows = False, .RowHeadersVisible = False, .AllowUserToResizeRows = False, _
         .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill}
+    Private mlblMsg As New Label With {.AutoSize = True, .ForeColor = Color.Red, .Margin = New Padding(3, 10, 12, 0)}
 
     Public Sub New()
         Dim pnl下 As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 40, .FlowDirection = FlowDirection.RightToLeft}
@@ -27,24 +28,26 @@ Public Class frmSK0302_設定
                 mdgv項目.Rows.Add(.strName, .intLevel, .intInit, .intIndex, .intTabStop, .intFocus, .strNewSet, .strMemo1, .strMemo2)
             End With
         Next
-        pnl下.Controls.AddRange({btnCancel, btn保存})
+        pnl下.Controls.AddRange({btnCancel, btn保存, mlblMsg})
         Controls.AddRange({mdgv項目, pnl下})
         AddHandler btn保存.Click, Sub() sub保存()
     End Sub
 
-    Private Sub mdgv項目_CellValidating(ByVal sender As Object, ByVal e As DataGridViewCellValidatingEventArgs) Handles mdgv項目.CellValidating
-        '数値項目は整数のみ、文字項目はカンマ不可 (XML の区切り)
-        Dim strVal As String = "" & e.FormattedValue
-        If e.ColumnIndex >= 1 AndAlso e.ColumnIndex <= 5 Then
-            e.Cancel = Not Integer.TryParse(strVal, Nothing)
-        ElseIf e.ColumnIndex >= 6 Then
-            e.Cancel = strVal.Contains(",")
-        End If
-        mdgv項目.Rows(e.RowIndex).ErrorText = If(e.Cancel, mdgv項目.Columns(e.ColumnIndex).HeaderText & " が正しくありません", "")
-    End Sub
-
     Private Sub sub保存()
-        If Not mdgv項目.EndEdit() Then Exit Sub
+        '数値項目は整数のみ、文字項目はカンマ不可 (XML の区切り)
+        Dim strEdit As String = If(mdgv項目.IsCurrentCellInEditMode, mdgv項目.EditingControl.Text, Nothing)
+        mdgv項目.EndEdit()
+        '編集中の文字を確定 (Mono は入力を始めた 1 文字だけでは確定しない)
+        If strEdit IsNot Nothing Then mdgv項目.CurrentCell.Value = strEdit
+        For Each row As DataGridViewRow In mdgv項目.Rows
+            For c As Integer = 1 To 8
+                If If(c <= 5, Not Integer.TryParse("" & row.Cells(c).Value, Nothing), ("" & row.Cells(c).Value).Contains(",")) Then
+                    mlblMsg.Text = row.Cells(0).Value & " の " & mdgv項目.Columns(c).HeaderText & " が正しくありません"
+                    mdgv項目.CurrentCell = row.Cells(c)
+                    Exit Sub
+                End If
+            Next
+        Next
         For i As Integer = 2 To 11
             With mdgv項目.Rows(i - 2)
                 gudt項目Data(i).intLevel = CInt(.Cells(1).Value)
