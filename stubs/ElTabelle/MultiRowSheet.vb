@@ -272,6 +272,7 @@ Namespace GrapeCity.Win.ElTabelle
                 Finally
                     mblnLeave = False
                 End Try
+                subRefocus()
                 If e.Cancel Then
                     If mtxt.Visible AndAlso ContainsFocus Then mtxt.Focus()
                     Return False
@@ -301,6 +302,15 @@ Namespace GrapeCity.Win.ElTabelle
                 If HighlightEditText Then mtxt.SelectAll() Else mtxt.SelectionStart = mtxt.TextLength
             End If
             RaiseEvent EnterEdit(Me, New MEnterEditEventArgs)
+        End Sub
+
+        ' [機能] モーダル画面 (メッセージ・検索) から戻ったとき、フォームの入力先がシートなら入力を戻す
+        Private Sub subRefocus()
+            If Not ContainsFocus AndAlso FindForm()?.ActiveControl Is Me Then
+                If Not mtxt.Visible Then mgrd.Focus() : Return
+                mtxt.Focus()
+                If HighlightEditText Then mtxt.SelectAll()
+            End If
         End Sub
 
         Private Sub subHideEdit()
@@ -358,6 +368,7 @@ Namespace GrapeCity.Win.ElTabelle
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
             Dim ptCur As Point = mgrd.CurrentCellAddress
             MyBase.OnKeyDown(e)
+            subRefocus()
             If e.Handled OrElse ptCur <> mgrd.CurrentCellAddress Then
                 e.Handled = True
             ElseIf mgrd.CurrentCell IsNot Nothing Then
@@ -389,14 +400,19 @@ Namespace GrapeCity.Win.ElTabelle
             Return True
         End Function
 
+        Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs)
+            MyBase.OnDoubleClick(e)
+            subRefocus()
+        End Sub
+
         Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
             MyBase.OnGotFocus(e)
             If mtxt.Visible Then mtxt.Focus() Else mgrd.Focus()
         End Sub
 
-        ' [機能] 空の数値セルは 0 として確定する
+        ' [機能] 空・数でない数値セルは 0 として確定する
         Private Sub subFixEmpty()
-            If mtxt.Visible AndAlso fncCell.Kind = "N" AndAlso mtxt.Text.Trim = "" Then subSetValue(mgrd.CurrentCellAddress.Y, mgrd.CurrentCellAddress.X, "0")
+            If mtxt.Visible AndAlso fncCell.Kind = "N" AndAlso Not IsNumeric(mtxt.Text) Then subSetValue(mgrd.CurrentCellAddress.Y, mgrd.CurrentCellAddress.X, "0")
         End Sub
 
         Protected Overrides Sub OnValidating(ByVal e As ComponentModel.CancelEventArgs)
