@@ -118,7 +118,7 @@ Namespace System.Data.OracleClient
         End Function
         Public Function ExecuteScalar() As Object
             Using cmd As MySqlCommand = fncMySqlCommand()
-                Return cmd.ExecuteScalar()
+                Return fncNumber(cmd.ExecuteScalar())
             End Using
         End Function
         Public Function ExecuteReader() As OracleDataReader
@@ -135,6 +135,12 @@ Namespace System.Data.OracleClient
                 cmd.Parameters.AddWithValue("@" & prm.ParameterName.TrimStart(":"c), prm.Value)
             Next
             Return cmd
+        End Function
+
+        ' Oracle の NUMBER は末尾の 0 を持たない (NUMBER(11,2) の 1000 は 1000.00 でなく 1000)
+        Friend Shared Function fncNumber(ByVal obj As Object) As Object
+            If TypeOf obj Is Decimal Then Return CDec(obj) / 1.0000000000000000000000000000D
+            Return obj
         End Function
 
         ' Oracle の SQL を MariaDB 用に変換: 外部結合 (+) と :NAME (文字列リテラル内は除く)
@@ -179,12 +185,12 @@ Namespace System.Data.OracleClient
         End Sub
         Default Public ReadOnly Property Item(ByVal name As String) As Object
             Get
-                Return mrdr(name)
+                Return OracleCommand.fncNumber(mrdr(name))
             End Get
         End Property
         Default Public ReadOnly Property Item(ByVal i As Integer) As Object
             Get
-                Return mrdr(i)
+                Return OracleCommand.fncNumber(mrdr(i))
             End Get
         End Property
         Public ReadOnly Property FieldCount As Integer
@@ -201,7 +207,7 @@ Namespace System.Data.OracleClient
             Return mrdr.Read()
         End Function
         Public Function GetValue(ByVal i As Integer) As Object
-            Return mrdr.GetValue(i)
+            Return OracleCommand.fncNumber(mrdr.GetValue(i))
         End Function
         Public Function IsDBNull(ByVal i As Integer) As Boolean
             Return mrdr.IsDBNull(i)
@@ -225,7 +231,14 @@ Namespace System.Data.OracleClient
         End Sub
         Public Function Fill(ByVal dtb As DataTable) As Integer
             Using cmd As MySqlCommand = SelectCommand.fncMySqlCommand(), dad As New MySqlDataAdapter(cmd)
-                Return dad.Fill(dtb)
+                Dim intRows As Integer = dad.Fill(dtb)
+                For Each dtr As DataRow In dtb.Rows
+                    For Each col As DataColumn In dtb.Columns
+                        If col.DataType Is GetType(Decimal) AndAlso Not dtr.IsNull(col) Then dtr(col) = OracleCommand.fncNumber(dtr(col))
+                    Next
+                Next
+                dtb.AcceptChanges()
+                Return intRows
             End Using
         End Function
     End Class
