@@ -236,8 +236,8 @@ Module modSK0302
     Private Function fnc端数処理(ByVal decKIN As Decimal, ByVal int端数 As Integer) As Decimal
         Select Case int端数
             Case 1 : Return Math.Round(decKIN, MidpointRounding.AwayFromZero)
-            Case 2 : Return Math.Ceiling(decKIN)
-            Case Else : Return Math.Floor(decKIN)
+            Case 2 : Return Math.Sign(decKIN) * Math.Ceiling(Math.Abs(decKIN))
+            Case Else : Return Math.Truncate(decKIN)
         End Select
     End Function
 
