@@ -117,8 +117,9 @@ Namespace cntFkeyPanel
             mbtnKey((intKey - 1) Mod 12 + 1).subFocus()
         End Sub
 
-        '[機能] キー押下 (使用可のキーだけ cntFkey_Mouse(True) → cntFkey_Down → cntFkey_Mouse(False))
+        '[機能] キー押下 (使用可のキーだけ cntFkey_Mouse(True) → cntFkey_Down → cntFkey_Mouse(False))、Shift+F1～F12 は F13～F24
         Public Sub cntFkey_Down_Chk(ByVal intKey As Integer)
+            If intKey <= 12 AndAlso (ModifierKeys And Keys.Shift) = Keys.Shift Then intKey += 12
             If Not mcntFPintF_FUNC(intKey) Then Exit Sub
             RaiseEvent cntFkey_Mouse(True, intKey)
             RaiseEvent cntFkey_Down(intKey)
