@@ -294,6 +294,9 @@ Module modSK0302
         For Each dtr As DataRow In dtb.Rows
             cbo.Items.Add(dtr("CD").ToString.PadLeft(6) & " " & dtr("NM").ToString)
         Next
+        'Mono は選択でフォーカスが移ると DropDownClosed を２度起こし、画面の幅戻しが２度引くため、閉じたら元の幅にする
+        Dim intWidth As Integer = cbo.Width
+        AddHandler cbo.DropDownClosed, Sub() cbo.Width = intWidth
     End Sub
 
     Private Function fncGetTable(ByVal strSQL As String, Optional ByVal intKUBN As Integer = 0) As DataTable
