@@ -473,6 +473,7 @@ Partial Public Class frmSK0302
                     Call sub画面項目セット処理()
                     gblnDenpAuto = fncCheck_CInt(gudt項目Data(11).strNewSet)
                     sub画面初期化(True)
+                    If gblnDenpAuto = True AndAlso genmMode = 処理Mode.新規 Then txtDenp.Text = mintNewDenp.ToString
                 End If
                 obj設定 = Nothing
                 CntFP.cntsubFP_Disp(1)
