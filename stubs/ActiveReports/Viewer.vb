@@ -24,8 +24,9 @@ Namespace DataDynamics.ActiveReports
         Private mdoc As Global.DataDynamics.ActiveReports.Document.Document
 
         Public Sub New()
-            mtxtView.Font = New Font("ＭＳ ゴシック", 10)
-            If mtxtView.Font.Name <> "ＭＳ ゴシック" Then mtxtView.Font = New Font("IPAGothic", 10)
+            '全角=半角2桁の幅になるよう偶数ピクセルで指定
+            mtxtView.Font = New Font("ＭＳ ゴシック", 14, GraphicsUnit.Pixel)
+            If mtxtView.Font.Name <> "ＭＳ ゴシック" Then mtxtView.Font = New Font("IPAGothic", 14, GraphicsUnit.Pixel)
             Controls.Add(mtxtView)
         End Sub
 
