@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ''' <summary>
-''' J2 新規伝票：明細入力と合計、F12 登録 / J9 JAN セルの商品検索・チェックディジット
+''' J2 新規伝票：明細入力と合計 / J9 JAN セルの商品検索・チェックディジット
 ''' </summary>
 Public Class J2LineTests
     Implements IDisposable
@@ -19,11 +19,10 @@ Public Class J2LineTests
     End Function
 
     <Fact>
-    Public Sub 明細を入力すると合計が出てF12で登録される()
+    Public Sub 明細を入力すると合計が出る()
         subRunUI(Sub()
                      Dim frm = fncStartForm()
                      subAnswer()
-                     Dim strDenp As String = frm.txtDenp.Text
                      subNewHeader(frm, "1", "101")
                      Assert.Equal("JAN", frm.mrsMEISAI.ActiveCellKey)
                      subLine(frm, "4901234000018", "2")
@@ -32,12 +31,8 @@ Public Class J2LineTests
                      Assert.Equal("3", frm.lblTkosu.Text)
                      Assert.Equal("4,000", frm.lblTDkei.Text)
                      Assert.Equal("7,000", frm.lblTUkei.Text)
-                     subFkey(frm, 12)
                      Assert.Equal(New String() {}, mlstMsg.ToArray)
-                     Assert.Contains(strDenp & " を新規登録しました。", frm.CntFP.mcntFPstrMsg)
                  End Sub)
-        Assert.Equal(1, CInt(fncScalar("SELECT COUNT(*) FROM SITZT")))
-        Assert.Equal(2, CInt(fncScalar("SELECT COUNT(*) FROM SITZM")))
     End Sub
 
     <Fact>

@@ -13,7 +13,7 @@ Namespace FrmPassWard
         Public Sub New()
             Me.Text = "パスワード入力"
             Me.FormBorderStyle = FormBorderStyle.FixedDialog
-            Me.StartPosition = FormStartPosition.CenterParent
+            Me.StartPosition = FormStartPosition.CenterScreen
             Me.ClientSize = New Size(260, 90)
             Me.MaximizeBox = False
             Me.MinimizeBox = False
