@@ -321,8 +321,9 @@ Partial Public Class frmSK0302
         Dim strJAN As String = ""
 
 
-        ' Rows are limited to 100. An active index of 100 would be the 101st row.
-        If 100 <= intMRow Then
+        ' Rows are limited to 100. An active index of 100 would be the 101st row, the entry row
+        ' after a 100th line; like any blank entry row ("0"), it can still be left.
+        If 100 <= intMRow AndAlso mrsMEISAI.ActiveCell.Text <> "0" Then
             strJAN = "登録は最大 " & 100 & "行までです。  追加出来ません。"
             MessageBox.Show(strJAN, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             mrsMEISAI.KeyAction(MKeyAction.Next)

@@ -404,8 +404,8 @@ Public Class rptSK0302SITZ
     End Sub
 
     ''' <summary>
-    ''' A slip that fits on one page (total under 2) hides the page number and its separator label.
-    ''' Slips on several pages show them.
+    ''' A slip that fits on one page (total under 2) hides the page number, its separator label and
+    ''' the page total. Slips on several pages show them.
     ''' </summary>
     Private Sub GroupHeader5_BeforePrint(ByVal sender As Object, ByVal e As System.EventArgs) Handles GroupHeader5.BeforePrint
         If CType(Me.txtPageTotal.Text, Integer) < 2 Then
@@ -413,7 +413,7 @@ Public Class rptSK0302SITZ
             Me.txtPageNum.Visible = False
             Me.lblHifun.Visible = False
         Else
-            Me.txtPageTotal.Visible = False
+            Me.txtPageTotal.Visible = True
             Me.txtPageNum.Visible = True
             Me.lblHifun.Visible = True
         End If

@@ -106,6 +106,29 @@ Public Class J2LineTests
     End Sub
 
     <Fact>
+    Public Sub 明細100行で101行目の入力行は空なら抜けられ_入力は断り_100行を登録する()
+        subRunUI(Sub()
+                     Dim frm = fncStartForm()
+                     subAnswer()
+                     subNewHeader(frm, "1", "101")
+                     For intI As Integer = 1 To 100
+                         subLine(frm, "4901234000018", "1")
+                     Next
+                     Assert.Equal({101, 100}, {frm.mrsMEISAI.MaxMRows, frm.mrsMEISAI.ActiveMRowIndex})
+                     subKey(frm.mrsMEISAI, Keys.Up)
+                     Assert.Equal(99, frm.mrsMEISAI.ActiveMRowIndex)
+                     Assert.Equal(New String() {}, mlstMsg.ToArray)
+                     subKey(frm.mrsMEISAI, Keys.Down)
+                     subCell(frm, "4901234000018")
+                     Assert.Equal({"登録は最大 100行までです。  追加出来ません。"}, mlstMsg.ToArray)
+                     Assert.Equal({101, 100}, {frm.mrsMEISAI.MaxMRows, frm.mrsMEISAI.ActiveMRowIndex})
+                     frm.mrsMEISAI.ActiveCell.Text = "0"
+                     subFkey(frm, 12)
+                 End Sub)
+        Assert.Equal(100, CInt(fncScalar("SELECT COUNT(*) FROM SITZM")))
+    End Sub
+
+    <Fact>
     Public Sub JANのEndでチェックディジットが付き_数でない数量は0になる()
         subRunUI(Sub()
                      Dim frm = fncStartForm()
