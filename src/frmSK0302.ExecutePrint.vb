@@ -98,7 +98,7 @@ Partial Public Class frmSK0302
         Me.Cursor = Cursors.WaitCursor
         '登録実行メッセージ用変数セット
         CntFP.mcntFPstrMsg = tmpCaption & " 実行中・・・"
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
         ' Refresh makes the panel paint the message before the blocking database work starts.
         Me.CntFP.Refresh()
 
@@ -109,7 +109,7 @@ Partial Public Class frmSK0302
             msg = "実行時のデータチェックで失敗しました。 処理を中止します。"
             MessageBox.Show(msg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             CntFP.mcntFPstrMsg = ""
-            CntFP.cntsubFP_Disp(5)
+            CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
             Me.Cursor = Cursors.Default
             Exit Function
 
@@ -151,7 +151,7 @@ Partial Public Class frmSK0302
             '終了メッセージ用文字列セット
             CntFP.mcntFPstrMsg = msg
 
-            CntFP.cntsubFP_Disp(5)
+            CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
 
 
         Else
@@ -161,7 +161,7 @@ Partial Public Class frmSK0302
 
             '終了メッセージ用文字列セット
             CntFP.mcntFPstrMsg = ""
-            CntFP.cntsubFP_Disp(5)
+            CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
 
         End If
 
@@ -177,26 +177,26 @@ Partial Public Class frmSK0302
     Private Sub txtUnsou_GotFocus(sender As Object, e As EventArgs) Handles txtUnsou.GotFocus
         CntFP.mcntFPstrMsg = "運送費を入力してください"
 
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
     End Sub
     Private Sub txtNEBIK_GotFocus(sender As Object, e As EventArgs) Handles txtNEBIK.GotFocus
         CntFP.mcntFPstrMsg = "値引額を入力してください"
 
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
 
     End Sub
 
     Private Sub txtTAX_GotFocus(sender As Object, e As EventArgs) Handles txtTAX.GotFocus
         CntFP.mcntFPstrMsg = "消費税額を入力してください"
 
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
     End Sub
 
 
     Private Sub txtGoukei_GotFocus(sender As Object, e As EventArgs) Handles txtGoukei.GotFocus
         CntFP.mcntFPstrMsg = "伝票合計額を入力してください"
 
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
 
     End Sub
     Private Sub txtGoukei_KeyDown(sender As Object, e As KeyEventArgs) Handles txtGoukei.KeyDown
@@ -270,11 +270,11 @@ Partial Public Class frmSK0302
 
         '登録実行メッセージ用変数セット
         CntFP.mcntFPstrMsg = " 印刷データ収集中・・・"
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
         Me.CntFP.Refresh()
 
-        ' mcntFPintPbar(0) is the bar's maximum and (1) its current value; cntsubFP_Disp(6)
-        ' redraws the bar, while 5 redraws the message.
+        ' mcntFPintPbar(0) is the bar's maximum and (1) its current value; cntsubFP_Disp(進捗バー)
+        ' redraws the bar, while メッセージ redraws the message.
         CntFP.mcntFPintPbar(0) = 100
         CntFP.mcntFPintPbar(1) = 0
 
@@ -305,7 +305,7 @@ Partial Public Class frmSK0302
 
         'プログレースバー
         CntFP.mcntFPintPbar(1) = 30   '進捗度30％へ 
-        CntFP.cntsubFP_Disp(6)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.進捗バー)
         Me.CntFP.Refresh()
 
         '印刷処理----------------------------
@@ -322,7 +322,7 @@ Partial Public Class frmSK0302
         '②印刷処理○○
         'プログレースバー
         CntFP.mcntFPintPbar(1) = 100    '進捗度100％へ 
-        CntFP.cntsubFP_Disp(6)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.進捗バー)
 
         ' Only a Yes from the viewer dialog counts as printed; the caller can use this to decide
         ' whether to mark the slips.
@@ -430,7 +430,7 @@ Partial Public Class frmSK0302
 
         '登録実行メッセージ用変数セット
         CntFP.mcntFPstrMsg = " 印刷済フラグ更新中・・・"
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
         Me.CntFP.Refresh()
 
         ' Only the company and program ID are set here; every other field of gobjSITZ keeps what

@@ -258,9 +258,9 @@ Partial Public Class frmSK0302
                         'あらかじめ項目指定
                         mrsMEISAI.Focus()
                         '行末へ
-                        mrsMEISAI.KeyAction(CType(18, MKeyAction))
+                        mrsMEISAI.KeyAction(MKeyAction.LastCellInMRow)
                         '行最初へ
-                        mrsMEISAI.KeyAction(CType(16, MKeyAction))
+                        mrsMEISAI.KeyAction(MKeyAction.FirstCellInMRow)
                     Case 処理Mode.変更, 処理Mode.削除
                         '表示ロジック
                         If fncGet_1伝票(False) Then
@@ -310,9 +310,9 @@ Partial Public Class frmSK0302
         'あらかじめ項目指定
         mrsMEISAI.Focus()
         '行末へ
-        mrsMEISAI.KeyAction(CType(18, MKeyAction))
+        mrsMEISAI.KeyAction(MKeyAction.LastCellInMRow)
         '行最初へ
-        mrsMEISAI.KeyAction(CType(16, MKeyAction))
+        mrsMEISAI.KeyAction(MKeyAction.FirstCellInMRow)
     End Sub
 
 
@@ -668,7 +668,7 @@ Partial Public Class frmSK0302
         ' Every control in the Handles list must carry its slot number, 2 to 11, in Tag.
         Dim intL As Integer = CInt(CType(sender, Control).Tag)
         CntFP.mcntFPstrMsg = gudt項目Data(intL).strMemo1
-        Call CntFP.cntsubFP_Disp(5)
+        Call CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
     End Sub
 #End Region
 

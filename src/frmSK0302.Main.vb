@@ -112,7 +112,7 @@ Partial Public Class frmSK0302
         Timer1.Enabled = False
 
         CntFP.mcntFPstrMsg = " 初期情報を取得中・・・  しばらくお待ち下さい"
-        CntFP.cntsubFP_Disp(5)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
         CntFP.Refresh()
         strMsg = fncInitDB()
 
@@ -187,7 +187,7 @@ Partial Public Class frmSK0302
         For intCnt = 1 To 24
             CntFP.mcntFPintF_FUNC(intCnt) = mblnFkeyUse(intCnt)
         Next
-        CntFP.cntsubFP_Disp(1)
+        CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.Ｆ通常)
     End Sub
 
     Private Sub sub画面初期化(ByVal blnKeyInit As Boolean)
@@ -282,7 +282,7 @@ Partial Public Class frmSK0302
         ''##############################################################################################
         Select Case e.KeyCode
             Case Keys.ShiftKey          'シフトキー
-                CntFP.cntsubFP_Disp(2)
+                CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.Ｆシフト)
             Case Keys.F1 To Keys.F24    'ファンクション キー
                 ' F1 to F24 become 1 to 24; for example F5 gives 5.
                 CntFP.cntFkey_Down_Chk(e.KeyCode - Keys.F1 + 1)
@@ -312,7 +312,7 @@ Partial Public Class frmSK0302
         ''##############################################################################################
         Select Case e.KeyCode
             Case Keys.ShiftKey          'シフトキー
-                CntFP.cntsubFP_Disp(1)
+                CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.Ｆ通常)
         End Select
     End Sub
 #End Region
@@ -348,7 +348,7 @@ Partial Public Class frmSK0302
             Case 3                      'F3 :取消
                 Call sub画面初期化(False)         '画面初期化
                 CntFP.mcntFPstrMsg = ""
-                CntFP.cntsubFP_Disp(5)
+                CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
 
                 If gblnDenpAuto = True AndAlso genmMode = 処理Mode.新規 Then
                     txtDenp.Text = mintNewDenp.ToString
@@ -424,9 +424,9 @@ Partial Public Class frmSK0302
 
                 Me.Cursor = Cursors.Default
                 CntFP.mcntFPintPbar(0) = 0
-                CntFP.cntsubFP_Disp(6)
+                CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.進捗バー)
                 CntFP.mcntFPstrMsg = ""
-                CntFP.cntsubFP_Disp(5)
+                CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)
                 Call subSetFocus_KeyControl()
             Case 11                     'F11
                 If genmMode = 処理Mode.変更 Or genmMode = 処理Mode.削除 Then
@@ -457,7 +457,7 @@ Partial Public Class frmSK0302
                 mblnChk_Cancel = False
                 Call fnc検索ByMasterGet(-14, Nothing)      '-14(All検索)
 
-                CntFP.cntsubFP_Disp(1)
+                CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.Ｆ通常)
 
                 Call subSetFocus_KeyControl()
 
@@ -476,7 +476,7 @@ Partial Public Class frmSK0302
                     If gblnDenpAuto = True AndAlso genmMode = 処理Mode.新規 Then txtDenp.Text = mintNewDenp.ToString
                 End If
                 obj設定 = Nothing
-                CntFP.cntsubFP_Disp(1)
+                CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.Ｆ通常)
                 Call subSetFocus_KeyControl()
         End Select
     End Sub

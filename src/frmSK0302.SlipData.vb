@@ -611,12 +611,12 @@ Partial Public Class frmSK0302
         If genmMode = 処理Mode.変更 Then
             ' Grid開始行へカーソルを移動
             mrsMEISAI.Focus()
-            mrsMEISAI.KeyAction(CType(18, MKeyAction))        '１行下げる
-            mrsMEISAI.KeyAction(CType(16, MKeyAction))
+            mrsMEISAI.KeyAction(MKeyAction.LastCellInMRow)        '１行下げる
+            mrsMEISAI.KeyAction(MKeyAction.FirstCellInMRow)
         ElseIf genmMode = 処理Mode.削除 Then
             'F12の実行で削除する
             CntFP.mcntFPstrMsg = " F12実行で、この伝票を削除します。"
-            CntFP.cntsubFP_Disp(5)     '実行、キャンセル
+            CntFP.cntsubFP_Disp(ファンクションキーパネル.表示_引数.メッセージ)     '実行、キャンセル
             CntFP.cntsubFP_Focus(12)
         End If
 
