@@ -625,16 +625,16 @@ Partial Public Class frmSK0302
             .txtDenp.Tag = KeyCtrl.伝票番号
 
             'フォーカス用マスタへの登録
-            mctrlKey(2) = .cboKUBUN
-            mctrlKey(3) = .chkItaku
-            mctrlKey(4) = .chkPrint
-            mctrlKey(5) = .txtTenpo
-            mctrlKey(6) = .txtSiire
-            mctrlKey(7) = .txtTanto
-            mctrlKey(8) = .txtBiko
-            mctrlKey(9) = .txtSDate
-            mctrlKey(10) = .txtDDate
-            mctrlKey(11) = .txtDenp
+            mctrlKey(KeyCtrl.区分) = .cboKUBUN
+            mctrlKey(KeyCtrl.委託仕入) = .chkItaku
+            mctrlKey(KeyCtrl.伝票印刷) = .chkPrint
+            mctrlKey(KeyCtrl.店舗) = .txtTenpo
+            mctrlKey(KeyCtrl.仕入先) = .txtSiire
+            mctrlKey(KeyCtrl.担当者) = .txtTanto
+            mctrlKey(KeyCtrl.備考) = .txtBiko
+            mctrlKey(KeyCtrl.処理日付) = .txtSDate
+            mctrlKey(KeyCtrl.伝票日付) = .txtDDate
+            mctrlKey(KeyCtrl.伝票番号) = .txtDenp
         End With
         '追加No65 End
 

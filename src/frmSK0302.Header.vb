@@ -59,35 +59,35 @@ Partial Public Class frmSK0302
         strData = Split(mXml画面定義.Xml区分, ",")
         ' Slot numbers 2 to 11 must match those in sub画面項目セット処理, subInit_KeyControl, the mctrlKey
         ' array and each header control's Tag, which HeddaControl_GotFocus uses as the slot index.
-        Call sub各項目定義変換処理(strData, 2)
+        Call sub各項目定義変換処理(strData, KeyCtrl.区分)
         '委託仕入（3）
         strData = Split(mXml画面定義.Xml委託仕入, ",")
-        Call sub各項目定義変換処理(strData, 3)
+        Call sub各項目定義変換処理(strData, KeyCtrl.委託仕入)
         '伝票印刷（4）
         strData = Split(mXml画面定義.Xml伝票印刷, ",")
-        Call sub各項目定義変換処理(strData, 4)
+        Call sub各項目定義変換処理(strData, KeyCtrl.伝票印刷)
         '店舗（5）
         strData = Split(mXml画面定義.Xml店舗, ",")
-        Call sub各項目定義変換処理(strData, 5)
+        Call sub各項目定義変換処理(strData, KeyCtrl.店舗)
         'ブランド（6）　
         strData = Split(mXml画面定義.Xml仕入先, ",")
         ' Slot 6, shown as ブランド, reads the XML supplier field.
-        Call sub各項目定義変換処理(strData, 6)
+        Call sub各項目定義変換処理(strData, KeyCtrl.仕入先)
         '担当者（7）
         strData = Split(mXml画面定義.Xml担当者, ",")
-        Call sub各項目定義変換処理(strData, 7)
+        Call sub各項目定義変換処理(strData, KeyCtrl.担当者)
         '備考（8）
         strData = Split(mXml画面定義.Xml備考, ",")
-        Call sub各項目定義変換処理(strData, 8)
+        Call sub各項目定義変換処理(strData, KeyCtrl.備考)
         '処理日付（9）
         strData = Split(mXml画面定義.Xml処理日付, ",")
-        Call sub各項目定義変換処理(strData, 9)
+        Call sub各項目定義変換処理(strData, KeyCtrl.処理日付)
         '伝票日付（10）
         strData = Split(mXml画面定義.Xml伝票日付, ",")
-        Call sub各項目定義変換処理(strData, 10)
+        Call sub各項目定義変換処理(strData, KeyCtrl.伝票日付)
         '伝票番号（11）
         strData = Split(mXml画面定義.Xml伝票番号, ",")
-        Call sub各項目定義変換処理(strData, 11)
+        Call sub各項目定義変換処理(strData, KeyCtrl.伝票番号)
 
     End Sub
     ''' <summary>
@@ -120,25 +120,25 @@ Partial Public Class frmSK0302
     Private Sub sub画面項目セット処理()
         With Me
             '区分（2）
-            subSet画面項目属性(2, .lbl区分, .cboKUBUN)
+            subSet画面項目属性(KeyCtrl.区分, .lbl区分, .cboKUBUN)
             '委託仕入（3）
-            subSet画面項目属性(3, Nothing, .chkItaku)
+            subSet画面項目属性(KeyCtrl.委託仕入, Nothing, .chkItaku)
             '伝票印刷（4）
-            subSet画面項目属性(4, Nothing, .chkPrint)
+            subSet画面項目属性(KeyCtrl.伝票印刷, Nothing, .chkPrint)
             '店舗（5）
-            subSet画面項目属性(5, .lblTenpoCD, .txtTenpo, .lblTenpoNM)
+            subSet画面項目属性(KeyCtrl.店舗, .lblTenpoCD, .txtTenpo, .lblTenpoNM)
             'ブランド（6）　
-            subSet画面項目属性(6, .lblSiireCD, .txtSiire, .lblSiireNM)
+            subSet画面項目属性(KeyCtrl.仕入先, .lblSiireCD, .txtSiire, .lblSiireNM)
             '担当者（7）
-            subSet画面項目属性(7, .lblTantoCD, .txtTanto, .lblTantoNM)
+            subSet画面項目属性(KeyCtrl.担当者, .lblTantoCD, .txtTanto, .lblTantoNM)
             '備考（8）
-            subSet画面項目属性(8, .lblBiko, .txtBiko)
+            subSet画面項目属性(KeyCtrl.備考, .lblBiko, .txtBiko)
             '処理日付（9）
-            subSet画面項目属性(9, .lblSDate, .txtSDate)
+            subSet画面項目属性(KeyCtrl.処理日付, .lblSDate, .txtSDate)
             '伝票日付（10）
-            subSet画面項目属性(10, .lblDDate, .txtDDate)
+            subSet画面項目属性(KeyCtrl.伝票日付, .lblDDate, .txtDDate)
             '伝票番号（11）
-            subSet画面項目属性(11, .lblDenp, .txtDenp)
+            subSet画面項目属性(KeyCtrl.伝票番号, .lblDenp, .txtDenp)
         End With
     End Sub
     ''' <summary>
@@ -160,7 +160,7 @@ Partial Public Class frmSK0302
                 NnsTxt.TabStop = CBool(.intTabStop)
                 If lblコメント IsNot Nothing Then lblコメント.Visible = True
                 ' lblSOUGAKU is never hidden here. Only slot 6 turns it on.
-                If intI = 6 Then lblSOUGAKU.Visible = True
+                If intI = KeyCtrl.仕入先 Then lblSOUGAKU.Visible = True
             End If
         End With
     End Sub
@@ -463,21 +463,21 @@ Partial Public Class frmSK0302
         ' Only slots with a positive init value are reset, unless bln初期化 forces all of slots 2 to
         ' 11. The cancel flag stays raised throughout so handlers that test it treat these changes
         ' as coming from code.
-        For intL = 2 To 11
+        For intL = KeyCtrl.区分 To KeyCtrl.伝票番号
             If 0 < gudt項目Data(intL).intInit Or bln初期化 Then
                 mblnChk_Cancel = True
 
                 Select Case intL
-                    Case 2
+                    Case KeyCtrl.区分
                         '区分（2）
                         cboKUBUN.SelectedIndex = gudt項目Data(intL).strNewSet
-                    Case 3
+                    Case KeyCtrl.委託仕入
                         '委託仕入（3）
                         chkItaku.Checked = gudt項目Data(intL).strNewSet
-                    Case 4
+                    Case KeyCtrl.伝票印刷
                         '伝票印刷（4）
                         chkPrint.Checked = gudt項目Data(intL).strNewSet
-                    Case 5
+                    Case KeyCtrl.店舗
                         '－店舗
                         If gintIni処理店舗 <> 99999 Then
                             mctrlKey(intL).Text = gintIni処理店舗.ToString
@@ -486,16 +486,16 @@ Partial Public Class frmSK0302
                             mctrlKey(intL).Text = ""
                             lblTenpoNM.Text = ""
                         End If
-                    Case 6
+                    Case KeyCtrl.仕入先
                         '－仕入先
                         mctrlKey(intL).Text = gudt項目Data(intL).strNewSet
                         lblSiireNM.Text = ""
                         lblSOUGAKU.Text = ""
-                    Case 7
+                    Case KeyCtrl.担当者
                         '－担当者
                         mctrlKey(intL).Text = glngIni担当者.ToString
                         lblTantoNM.Text = fncGetNM_MyTable(gdtbTANTO, glngIni担当者)
-                    Case 9, 10
+                    Case KeyCtrl.処理日付, KeyCtrl.伝票日付
                         '－処理日付
                         '－伝票日付
                         If Trim(gudt項目Data(intL).strNewSet) = "" OrElse 0 = CInt(gudt項目Data(intL).strNewSet) Then
@@ -503,12 +503,12 @@ Partial Public Class frmSK0302
                         Else
                             mctrlKey(intL).Text = Format(Today, "yyyy/MM/dd")
                         End If
-                    Case 11
+                    Case KeyCtrl.伝票番号
                         '－伝票番号
                         '伝票番号自動採番 AND 新規処理の画面初期化は触らない
                         If gblnDenpAuto = True And bln初期化 = False And genmMode = 処理Mode.新規 Then
                         Else
-                            mctrlKey(11).Text = ""
+                            mctrlKey(KeyCtrl.伝票番号).Text = ""
                         End If
                     ' Only slot 8, 備考, reaches here.
                     Case Else
@@ -528,10 +528,10 @@ Partial Public Class frmSK0302
         ' auto-numbering sends focus to the slip date instead, and slot 6 is the fallback.
         Dim intL As Integer
         mblnChk_Cancel = True
-        For intL = 2 To 11
+        For intL = KeyCtrl.区分 To KeyCtrl.伝票番号
             If 0 < gudt項目Data(intL).intFocus Then
-                If intL = 11 AndAlso gblnDenpAuto = True Then
-                    mctrlKey(10).Focus()
+                If intL = KeyCtrl.伝票番号 AndAlso gblnDenpAuto = True Then
+                    mctrlKey(KeyCtrl.伝票日付).Focus()
                 Else
                     mctrlKey(intL).Focus()
                 End If
@@ -539,7 +539,7 @@ Partial Public Class frmSK0302
                 Exit Sub
             End If
         Next
-        mctrlKey(6).Focus()
+        mctrlKey(KeyCtrl.仕入先).Focus()
         mblnChk_Cancel = False
 
     End Sub
@@ -552,10 +552,10 @@ Partial Public Class frmSK0302
         Dim intL As Integer = 0
 
         '必須入力チェック
-        For intL = 5 To 11
+        For intL = KeyCtrl.店舗 To KeyCtrl.伝票番号
 
             '必須項目に伴う4項目が全て入力された場合
-            If intL = 8 Then Continue For '備考は任意入力
+            If intL = KeyCtrl.備考 Then Continue For '備考は任意入力
 
             ' The loop stops at the first blank required slot, so intL keeps that slot for the
             ' focus call below. Slot 8 is never required.
@@ -563,12 +563,12 @@ Partial Public Class frmSK0302
                 '入力項目に不足あり
                 Select Case intL
 
-                    Case 5 : strMSG = "仕入事業部の入力がありません"
-                    Case 6 : strMSG = "ブランドの入力がありません"
-                    Case 7 : strMSG = "担当者の入力がありません"
-                    Case 9 : strMSG = "処理日の入力がありません"
-                    Case 10 : strMSG = "伝票日付の入力がありません"
-                    Case 11 : strMSG = "伝票番号の入力がありません"
+                    Case KeyCtrl.店舗 : strMSG = "仕入事業部の入力がありません"
+                    Case KeyCtrl.仕入先 : strMSG = "ブランドの入力がありません"
+                    Case KeyCtrl.担当者 : strMSG = "担当者の入力がありません"
+                    Case KeyCtrl.処理日付 : strMSG = "処理日の入力がありません"
+                    Case KeyCtrl.伝票日付 : strMSG = "伝票日付の入力がありません"
+                    Case KeyCtrl.伝票番号 : strMSG = "伝票番号の入力がありません"
                 End Select
 
                 Exit For
@@ -581,7 +581,7 @@ Partial Public Class frmSK0302
             '存在しない項目がないか
             If "未登録" = fncGetNM_MyTable(gdtbTENPO, CInt(txtTenpo.Text)) Then
                 strMSG = "仕入事業部の登録がありません"
-                intL = 5
+                intL = KeyCtrl.店舗
             End If
         End If
 
@@ -589,7 +589,7 @@ Partial Public Class frmSK0302
             '存在しない項目がないか
             If "未登録" = fncGetNM_MyTable(gdtbSIIRE, CInt(txtSiire.Text)) Then
                 strMSG = "ブランドの登録がありません"
-                intL = 6
+                intL = KeyCtrl.仕入先
             End If
         End If
 
@@ -597,7 +597,7 @@ Partial Public Class frmSK0302
             '存在しない項目がないか
             If "未登録" = fncGetNM_MyTable(gdtbTANTO, CInt(txtTanto.Text)) Then
                 strMSG = "担当者番号の登録がありません"
-                intL = 7
+                intL = KeyCtrl.担当者
             End If
         End If
 
@@ -607,7 +607,7 @@ Partial Public Class frmSK0302
             Return False
         Else
             ' A slip number of 0 fails without any message.
-            If CInt(mctrlKey(11).Text.Trim) = 0 Then
+            If CInt(mctrlKey(KeyCtrl.伝票番号).Text.Trim) = 0 Then
                 Return False
             Else
                 Return True
@@ -619,10 +619,10 @@ Partial Public Class frmSK0302
         Dim strMSG As String = ""
         Dim intL As Integer = 0
         '必須入力チェック
-        For intL = 5 To 11
+        For intL = KeyCtrl.店舗 To KeyCtrl.伝票番号
 
             '必須項目に伴う4項目が全て入力された場合
-            If intL = 8 Then Continue For '備考は任意入力
+            If intL = KeyCtrl.備考 Then Continue For '備考は任意入力
 
             ' A value of 0 counts as missing here. Staff and processing date are optional for
             ' change and delete, and no master lookups are made.
@@ -630,12 +630,12 @@ Partial Public Class frmSK0302
                 '入力項目に不足あり
                 Select Case intL
 
-                    Case 5 : strMSG = "仕入事業部の入力がありません"
-                    Case 6 : strMSG = "ブランドの入力がありません"
-                    Case 7 : Continue For
-                    Case 9 : Continue For
-                    Case 10 : strMSG = "伝票日付の入力がありません"
-                    Case 11 : strMSG = "伝票番号の入力がありません"
+                    Case KeyCtrl.店舗 : strMSG = "仕入事業部の入力がありません"
+                    Case KeyCtrl.仕入先 : strMSG = "ブランドの入力がありません"
+                    Case KeyCtrl.担当者 : Continue For
+                    Case KeyCtrl.処理日付 : Continue For
+                    Case KeyCtrl.伝票日付 : strMSG = "伝票日付の入力がありません"
+                    Case KeyCtrl.伝票番号 : strMSG = "伝票番号の入力がありません"
                 End Select
                 Exit For
             End If

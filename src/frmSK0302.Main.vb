@@ -124,7 +124,7 @@ Partial Public Class frmSK0302
         End If
 
         ' Item 11 decides whether new slips get their number from the sequence.
-        gblnDenpAuto = fncCheck_CInt(gudt項目Data(11).strNewSet)
+        gblnDenpAuto = fncCheck_CInt(gudt項目Data(KeyCtrl.伝票番号).strNewSet)
 
         subMF_Index_Get_Tenpo(Me.cboTenpo)
         subMF_Index_Get_Siire(cboSiire)
@@ -471,7 +471,7 @@ Partial Public Class frmSK0302
                     subXml_画面定義_Read()
                     subXml_to_項目Data()
                     Call sub画面項目セット処理()
-                    gblnDenpAuto = fncCheck_CInt(gudt項目Data(11).strNewSet)
+                    gblnDenpAuto = fncCheck_CInt(gudt項目Data(KeyCtrl.伝票番号).strNewSet)
                     sub画面初期化(True)
                     If gblnDenpAuto = True AndAlso genmMode = 処理Mode.新規 Then txtDenp.Text = mintNewDenp.ToString
                 End If
@@ -492,16 +492,16 @@ Partial Public Class frmSK0302
 
         ' Items 2 to 11 map one by one onto these XML fields; the same mapping has to hold when
         ' the file is read back.
-        mXml画面定義.Xml区分 = fncMake1Line(gudt項目Data(2))
-        mXml画面定義.Xml委託仕入 = fncMake1Line(gudt項目Data(3))
-        mXml画面定義.Xml伝票印刷 = fncMake1Line(gudt項目Data(4))
-        mXml画面定義.Xml店舗 = fncMake1Line(gudt項目Data(5))
-        mXml画面定義.Xml仕入先 = fncMake1Line(gudt項目Data(6))
-        mXml画面定義.Xml担当者 = fncMake1Line(gudt項目Data(7))
-        mXml画面定義.Xml備考 = fncMake1Line(gudt項目Data(8))
-        mXml画面定義.Xml処理日付 = fncMake1Line(gudt項目Data(9))
-        mXml画面定義.Xml伝票日付 = fncMake1Line(gudt項目Data(10))
-        mXml画面定義.Xml伝票番号 = fncMake1Line(gudt項目Data(11))
+        mXml画面定義.Xml区分 = fncMake1Line(gudt項目Data(KeyCtrl.区分))
+        mXml画面定義.Xml委託仕入 = fncMake1Line(gudt項目Data(KeyCtrl.委託仕入))
+        mXml画面定義.Xml伝票印刷 = fncMake1Line(gudt項目Data(KeyCtrl.伝票印刷))
+        mXml画面定義.Xml店舗 = fncMake1Line(gudt項目Data(KeyCtrl.店舗))
+        mXml画面定義.Xml仕入先 = fncMake1Line(gudt項目Data(KeyCtrl.仕入先))
+        mXml画面定義.Xml担当者 = fncMake1Line(gudt項目Data(KeyCtrl.担当者))
+        mXml画面定義.Xml備考 = fncMake1Line(gudt項目Data(KeyCtrl.備考))
+        mXml画面定義.Xml処理日付 = fncMake1Line(gudt項目Data(KeyCtrl.処理日付))
+        mXml画面定義.Xml伝票日付 = fncMake1Line(gudt項目Data(KeyCtrl.伝票日付))
+        mXml画面定義.Xml伝票番号 = fncMake1Line(gudt項目Data(KeyCtrl.伝票番号))
 
 
         serializer.Serialize(writer, mXml画面定義)
