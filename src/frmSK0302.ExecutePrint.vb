@@ -263,8 +263,6 @@ Partial Public Class frmSK0302
         Dim intGyo As Int32 = -1
         Dim rpt As rptSK0302SITZ
         Dim msg As String = ""
-        Dim tmpCaption As String = ""
-        Dim intPBar As Int32
 
         Me.Cursor = Cursors.WaitCursor
 
@@ -290,8 +288,6 @@ Partial Public Class frmSK0302
         ' The names are filled in before the row count is checked; an empty table simply skips the
         ' loop.
         subSetColorSizeNM(gdtbPrint)
-
-        intPBar = 20
 
         '印刷データなし
         If intGyo = 0 Then
@@ -751,10 +747,7 @@ Partial Public Class frmSK0302
 
         With mrsMEISAI
             ' Multi-rows alternate white and a light cyan of RGB 192, 255, 255.
-            tmpColors = New Color() {Color.White, _
-                                     Color.FromArgb(CType(CType(192, Byte), Integer), _
-                                                    CType(CType(255, Byte), Integer), _
-                                                    CType(CType(255, Byte), Integer))}
+            tmpColors = New Color() {Color.White, Color.FromArgb(192, 255, 255)}
 
             .AlternateMRowColor = True
             .MRowColorPattern = tmpColors

@@ -367,8 +367,6 @@ Partial Public Class frmSK0302
     ''' </summary>
     Private Function fncGetSiireInfo(ByVal intSiire As Integer) As Boolean
         fncGetSiireInfo = False
-        Dim strTerm As String = ""
-        Dim strMSG As String = ""
         ReDim gobjSiire.mudtSIIRE(0)
 
         gobjSiire.mudtSIIRE(0).mintKAISYA = gintIni会社
@@ -688,11 +686,9 @@ Partial Public Class frmSK0302
         lblTenpoNM.Refresh()
     End Sub
     Private Sub txtTenpo_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTenpo.DoubleClick, lblTenpoCD.Click
-        Dim intL As Integer = 3
-
         If txtTenpo.Enabled = False Then Exit Sub
 
-        Dim lngCD As Long = fnc検索ByMasterGet(intL, lblTenpoNM)
+        Dim lngCD As Long = fnc検索ByMasterGet(3, lblTenpoNM)
         If -1 < lngCD Then
             'CD戻値有り
 
@@ -726,11 +722,9 @@ Partial Public Class frmSK0302
 
     End Sub
     Private Sub txtSiire_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSiire.DoubleClick, lblSiireCD.Click
-        Dim intL As Integer = 8
-
         If txtSiire.Enabled = False Then Exit Sub
 
-        Dim lngCD As Long = fnc検索ByMasterGet(intL, lblSiireNM)
+        Dim lngCD As Long = fnc検索ByMasterGet(8, lblSiireNM)
         If -1 < lngCD Then
             'CD戻値有り
             txtSiire.Text = lngCD.ToString
@@ -758,11 +752,9 @@ Partial Public Class frmSK0302
         End If
     End Sub
     Private Sub txtTanto_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTanto.DoubleClick, lblTantoCD.Click
-        Dim intL As Integer = 14
-
         If txtTanto.Enabled = False Then Exit Sub
 
-        Dim lngCD As Long = fnc検索ByMasterGet(intL, lblTantoNM)
+        Dim lngCD As Long = fnc検索ByMasterGet(14, lblTantoNM)
         If -1 < lngCD Then
             'CD戻値有り
             txtTanto.Text = lngCD.ToString

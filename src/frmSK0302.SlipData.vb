@@ -57,7 +57,7 @@ Partial Public Class frmSK0302
 
         gudtMeisai(int).decUKIN = udtSYOHN.mdecUKIN        ' 単価/込み 丸め
         gudtMeisai(int).decUKINS = udtSYOHN.mdecUKINS      ' 単価/込(丸めなし)
-        gudtMeisai(int).decDKINN = CDec(udtSYOHN.mintGENKA) ' 単価/抜(丸めなし)
+        gudtMeisai(int).decDKINN = udtSYOHN.mintGENKA ' 単価/抜(丸めなし)
 
         ' Amounts are multiplied by decKOSU already stored in this entry; this sub never sets the
         ' quantity, so it must be set before the call or every total becomes 0.
@@ -131,8 +131,6 @@ Partial Public Class frmSK0302
         Dim intLoopCount As Integer         '取得件数
         Dim intPnt As Integer               '表示行数
         Dim blnItemFind As Boolean          '商品登録チェック戻り値
-        Dim strSIZE_Name As String = ""     '名称取得
-        Dim i As Integer
 
         'Grid配列初期化
         mrsMEISAI.MaxMRows = intReadMax + 1
@@ -142,18 +140,17 @@ Partial Public Class frmSK0302
         For intLoopCount = 1 To intReadMax
 
             intPnt = intLoopCount - 1                         '表示件数カウント
-            i = intLoopCount
-            gudtMeisai(i).intLine = intLoopCount               '行
+            gudtMeisai(intLoopCount).intLine = intLoopCount               '行
 
             ' Return slips are saved with quantity 0, so on load the quantity is rebuilt as amount
             ' / unit price, for example 3000 / 1000 = 3; a zero unit price gives 0 instead of
             ' dividing by zero.
             If udtkey.intKUBN = 3 Then '返品
-                If gudtMeisai(i).decUKINN = 0 Then
-                    gudtMeisai(i).decKOSU = 0
+                If gudtMeisai(intLoopCount).decUKINN = 0 Then
+                    gudtMeisai(intLoopCount).decKOSU = 0
                 Else
                     ' 個数
-                    gudtMeisai(i).decKOSU = gudtMeisai(i).decUKEIN / gudtMeisai(i).decUKINN
+                    gudtMeisai(intLoopCount).decKOSU = gudtMeisai(intLoopCount).decUKEIN / gudtMeisai(intLoopCount).decUKINN
                 End If
             End If
 
@@ -162,45 +159,45 @@ Partial Public Class frmSK0302
             ' fnc部門_get.
             gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}               'データ領域確保
             gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社         '会社
-            gobjBumon.mudtBUMON(0).mintCD = gudtMeisai(i).intBUMON               '部門コード ｸﾞﾘｯﾄﾞに設定
+            gobjBumon.mudtBUMON(0).mintCD = gudtMeisai(intLoopCount).intBUMON               '部門コード ｸﾞﾘｯﾄﾞに設定
 
             If gobjBumon.fnc部門_get Then
                 mrsMEISAI(intPnt, "ITEM").Value = gobjBumon.mudtBUMON(0).mstrNM
                 ' The size name comes from the department's size kubun only when the department is
                 ' found; otherwise the cell keeps its previous value.
                 If gintSize_Select = 0 Then
-                    mrsMEISAI(intPnt, "SIZE").Value = fncGetSIZE_NM(gobjBumon.mudtBUMON(0).mintSIZEKUBN, gudtMeisai(i).intSIZENO, 0)
+                    mrsMEISAI(intPnt, "SIZE").Value = fncGetSIZE_NM(gobjBumon.mudtBUMON(0).mintSIZEKUBN, gudtMeisai(intLoopCount).intSIZENO, 0)
                 End If
             End If
             If gintSize_Select <> 0 Then
-                mrsMEISAI(intPnt, "SIZE").Value = gudtMeisai(i).strSIZENAME
+                mrsMEISAI(intPnt, "SIZE").Value = gudtMeisai(intLoopCount).strSIZENAME
             End If
 
             If gintColor_Select = 0 Then
-                mrsMEISAI(intPnt, "COLOR").Value = fncGetNM_MyTable(gdtbCOLOR, gudtMeisai(i).intCOLONO)       '色名 
+                mrsMEISAI(intPnt, "COLOR").Value = fncGetNM_MyTable(gdtbCOLOR, gudtMeisai(intLoopCount).intCOLONO)       '色名 
             Else
-                mrsMEISAI(intPnt, "COLOR").Value = gudtMeisai(i).strCOLONAME
+                mrsMEISAI(intPnt, "COLOR").Value = gudtMeisai(intLoopCount).strCOLONAME
             End If
 
-            mrsMEISAI(intPnt, "JAN").Value = gudtMeisai(i).lngJAN             ' ＪＡＮ
+            mrsMEISAI(intPnt, "JAN").Value = gudtMeisai(intLoopCount).lngJAN             ' ＪＡＮ
 
-            mrsMEISAI(intPnt, "HINBAN_CD").Value = gudtMeisai(i).strHINBAN   '品番
-            mrsMEISAI(intPnt, "KOSU").Value = gudtMeisai(i).decKOSU           'Kosuu
+            mrsMEISAI(intPnt, "HINBAN_CD").Value = gudtMeisai(intLoopCount).strHINBAN   '品番
+            mrsMEISAI(intPnt, "KOSU").Value = gudtMeisai(intLoopCount).decKOSU           'Kosuu
 
-            mrsMEISAI(intPnt, "UKIN").Value = gudtMeisai(i).decUKINN         '売上単価
-            mrsMEISAI(intPnt, "UKEI").Value = gudtMeisai(i).decUKEIN         '売上金額
+            mrsMEISAI(intPnt, "UKIN").Value = gudtMeisai(intLoopCount).decUKINN         '売上単価
+            mrsMEISAI(intPnt, "UKEI").Value = gudtMeisai(intLoopCount).decUKEIN         '売上金額
 
 
-            mrsMEISAI(intPnt, "KISETU").Value = fncGetNM_MyTable(gdtb季節, gudtMeisai(i).intKISETU)             ' 季節
+            mrsMEISAI(intPnt, "KISETU").Value = fncGetNM_MyTable(gdtb季節, gudtMeisai(intLoopCount).intKISETU)             ' 季節
             If gintIni下代表示 > 0 Then
-                mrsMEISAI(intPnt, "DKIN").Value = gudtMeisai(i).decDKINN         '原価単価
-                mrsMEISAI(intPnt, "DKEI").Value = gudtMeisai(i).decDKEIN         '原価金額
+                mrsMEISAI(intPnt, "DKIN").Value = gudtMeisai(intLoopCount).decDKINN         '原価単価
+                mrsMEISAI(intPnt, "DKEI").Value = gudtMeisai(intLoopCount).decDKEIN         '原価金額
             End If
 
             With gobjSYOHN
                 .mintKaisya = udtkey.intKAISYA
                 .mintTenpo = udtkey.intTENPO
-                .mlngCd = gudtMeisai(i).lngJAN 'JANコードをセット
+                .mlngCd = gudtMeisai(intLoopCount).lngJAN 'JANコードをセット
                 blnItemFind = .fncSyohn_Check    '商品マスターの読込
                 '名称をセットする
                 If blnItemFind Then
@@ -211,17 +208,17 @@ Partial Public Class frmSK0302
             End With
 
             ' 2004/06/05 POSと比較するフィールドを編集する
-            gudtMeisai(i).lngJan_Old = gudtMeisai(i).lngJAN
+            gudtMeisai(intLoopCount).lngJan_Old = gudtMeisai(intLoopCount).lngJAN
             ' The loaded values are kept as the baseline for the comparison fields, so they must
             ' be set after any quantity rebuild above.
-            gudtMeisai(i).decZKOSU_Old = gudtMeisai(i).decKOSU
-            gudtMeisai(i).decZDKEI_Old = gudtMeisai(i).decDKEI
-            gudtMeisai(i).decZUKEI_Old = gudtMeisai(i).decUKEI
+            gudtMeisai(intLoopCount).decZKOSU_Old = gudtMeisai(intLoopCount).decKOSU
+            gudtMeisai(intLoopCount).decZDKEI_Old = gudtMeisai(intLoopCount).decDKEI
+            gudtMeisai(intLoopCount).decZUKEI_Old = gudtMeisai(intLoopCount).decUKEI
 
             ' 2004/06/01 IniFileValue 保存
-            gudtIniValue(intLoopCount).decUKIN = gudtMeisai(i).decUKIN      '単価
-            gudtIniValue(intLoopCount).decUKINS = gudtMeisai(i).decUKINS     '単価
-            gudtIniValue(intLoopCount).decUKINN = gudtMeisai(i).decUKINN     '単価
+            gudtIniValue(intLoopCount).decUKIN = gudtMeisai(intLoopCount).decUKIN      '単価
+            gudtIniValue(intLoopCount).decUKINS = gudtMeisai(intLoopCount).decUKINS     '単価
+            gudtIniValue(intLoopCount).decUKINN = gudtMeisai(intLoopCount).decUKINN     '単価
         Next
 
         ' Marks the last row as the entry row.
@@ -358,7 +355,7 @@ Partial Public Class frmSK0302
         gudtGoukei.decSORYO = 0
         ' The saved tax is read back from the text box, not the computed value, so a hand-entered
         ' tax is what gets stored.
-        gudtGoukei.decTAXKIN = CDec(fncCheck_CLng(txtTAX.Text))
+        gudtGoukei.decTAXKIN = fncCheck_CLng(txtTAX.Text)
         gudtGoukei.decTKKEI = dec税区分_0_原価
         gudtGoukei.decTKKEIS = dec税区分_0_原価求入金額
         gudtGoukei.decTKKEIN = dec税区分_0_原価_内税
@@ -419,8 +416,8 @@ Partial Public Class frmSK0302
             .txtGoukei.Text = Format(int総合計額Work, "##,###,###,##0")
         End With
 
-        gudtGoukei.decSORYO = CDec(intSORYOU)
-        gudtGoukei.decNEBIKI = CDec(intNEBIKI)
+        gudtGoukei.decSORYO = intSORYOU
+        gudtGoukei.decNEBIKI = intNEBIKI
         mint総合計額 = int総合計額Work
 
     End Sub
