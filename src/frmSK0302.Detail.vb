@@ -171,7 +171,7 @@ Partial Public Class frmSK0302
     Private Sub mrsMEISAI_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles mrsMEISAI.KeyDown
 
         Dim intMRow As Integer = mrsMEISAI.ActiveMRowIndex
-        Dim strJAN As String
+        Dim strMsg As String
 
         If intMRow < 0 Then Exit Sub
 
@@ -216,8 +216,8 @@ Partial Public Class frmSK0302
                             If gobj共通JAN.fncＪＡＮ_Chk_Add Then
                                 mrsMEISAI.ActiveCell.Text = gobj共通JAN.mlngOutJAN.ToString
                             Else
-                                strJAN = "チェックディジットの付加エラー"
-                                MessageBox.Show(strJAN, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                strMsg = "チェックディジットの付加エラー"
+                                MessageBox.Show(strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                             End If
                         End If
                     Case Else
@@ -318,14 +318,14 @@ Partial Public Class frmSK0302
     Private Function fncCheckSet_MrsValue(ByVal sender As Object, ByVal bln矢印key As Boolean) As Boolean
 
         Dim intMRow As Integer = mrsMEISAI.ActiveMRowIndex
-        Dim strJAN As String = ""
+        Dim strMsg As String = ""
 
 
         ' Rows are limited to 100. An active index of 100 would be the 101st row, the entry row
         ' after a 100th line; like any blank entry row ("0"), it can still be left.
         If 100 <= intMRow AndAlso mrsMEISAI.ActiveCell.Text <> "0" Then
-            strJAN = "登録は最大 " & 100 & "行までです。  追加出来ません。"
-            MessageBox.Show(strJAN, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            strMsg = "登録は最大 " & 100 & "行までです。  追加出来ません。"
+            MessageBox.Show(strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             mrsMEISAI.KeyAction(MKeyAction.Next)
             Return False
         End If
@@ -362,12 +362,12 @@ Partial Public Class frmSK0302
                 End If
 
                 '定型処理 マスタから当該品のデータ取得
-                strJAN = fncCell_JAN(intMRow)
-                If strJAN <> "" Then
+                strMsg = fncCell_JAN(intMRow)
+                If strMsg <> "" Then
 
                     ' The message is suppressed while cancelling, but the check still fails.
                     If mblnChk_Cancel = False Then
-                        MessageBox.Show(strJAN, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        MessageBox.Show(strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End If
 
                     Return False

@@ -341,7 +341,7 @@ Partial Public Class frmSK0302
         '###############################################################################################
         ''*　機能 : FKey選択
         ''##############################################################################################
-        Dim objPasswoard As FrmPassWard.frmPassW
+        Dim objPassWord As FrmPassWard.frmPassW
         Select Case e
             Case 1                      'F1 :終了
                 Me.Close()
@@ -365,15 +365,15 @@ Partial Public Class frmSK0302
                 subFkey_Function()
                 Call subSetFocus_KeyControl()
             Case 7                      'F7 :変更
-                objPasswoard = Nothing
+                objPassWord = Nothing
                 If gintIni伝票変更Pass > 0 Then
-                    objPasswoard = New FrmPassWard.frmPassW()
-                    objPasswoard.ShowDialog()
+                    objPassWord = New FrmPassWard.frmPassW()
+                    objPassWord.ShowDialog()
                 End If
                 ' When the setting is 0 the OrElse stops before the dialog result is read, because
                 ' no password dialog is created in that case.
                 If gintIni伝票変更Pass = 0 OrElse _
-                objPasswoard.DialogResult = Windows.Forms.DialogResult.Yes Then
+                objPassWord.DialogResult = Windows.Forms.DialogResult.Yes Then
                     genmMode = 処理Mode.変更
                     Call sub処理区分画面設定(genmMode)
                     mblnFkeyUse(11) = True
@@ -381,13 +381,13 @@ Partial Public Class frmSK0302
                     Call subSetFocus_KeyControl()
                 End If
             Case 8                      'F8 :削除
-                objPasswoard = Nothing
+                objPassWord = Nothing
                 If gintIni伝票削除Pass > 0 Then
-                    objPasswoard = New FrmPassWard.frmPassW()
-                    objPasswoard.ShowDialog()
+                    objPassWord = New FrmPassWard.frmPassW()
+                    objPassWord.ShowDialog()
                 End If
                 If gintIni伝票削除Pass = 0 OrElse _
-                objPasswoard.DialogResult = Windows.Forms.DialogResult.Yes Then
+                objPassWord.DialogResult = Windows.Forms.DialogResult.Yes Then
                     genmMode = 処理Mode.削除
                     Call sub処理区分画面設定(genmMode)
                     mblnFkeyUse(11) = True

@@ -131,8 +131,8 @@ Partial Public Class frmSK0302
 
     Private Function fncGetDenpCount(ByVal blnFullKey As Boolean) As Integer
         ' Combo index 0 maps to category 2, index 1 to category 3, and so on.
-        Dim inkubn As Integer = cboKUBUN.SelectedIndex + 2
-        Dim inSdate As Integer = fncCheck_CInt(txtSDate.Text)
+        Dim intKUBN As Integer = cboKUBUN.SelectedIndex + 2
+        Dim intSDate As Integer = fncCheck_CInt(txtSDate.Text)
         Dim intSEQ As Integer
 
         gobjSITZ.mintKaisya = gintIni会社
@@ -142,9 +142,9 @@ Partial Public Class frmSK0302
             .mudtKey.intKAISYA = gintIni会社
             ' Without the full key the processing date is sent as 0, so the sequence check ignores
             ' it.
-            .mudtKey.intS_DATE = IIf(blnFullKey, inSdate, 0) 'blnFullKeyがFalseはBlank
+            .mudtKey.intS_DATE = IIf(blnFullKey, intSDate, 0) 'blnFullKeyがFalseはBlank
             .mudtKey.intTENPO = fncCheck_CInt(txtTenpo.Text)
-            .mudtKey.intKUBN = inkubn
+            .mudtKey.intKUBN = intKUBN
             .mudtKey.intSIIRE = fncCheck_CInt(txtSiire.Text)
             .mudtKey.intDDATE = fncCheck_CInt(txtDDate.Text)
             .mudtKey.intDENP = fncCheck_CInt(txtDenp.Text)

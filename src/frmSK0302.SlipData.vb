@@ -21,106 +21,106 @@ Partial Public Class frmSK0302
 
         ' gudtMeisai is 1-based: grid row intMRow is array index intMRow + 1, and index 0 holds no
         ' line.
-        Dim int As Integer = intMRow + 1
+        Dim intRow As Integer = intMRow + 1
 
-        gudtMeisai(int).intLine = intMRow + 1           'Ｇ行数
-        gudtMeisai(int).intMKUBN = udtSYOHN.mintSETKUB  'セット区分
-        gudtMeisai(int).intBGYO = 0                     '部コード 行
-        gudtMeisai(int).lngTANTO = fncCheck_CInt(txtTanto.Text)           '担当者コード  
-        gudtMeisai(int).intMAKER = udtSYOHN.mintMAKER   'メーカー
-        gudtMeisai(int).intBUMON = udtSYOHN.mintBUMON   '部門コード
-        gudtMeisai(int).lngJAN = udtSYOHN.mlngCD        'JANコード
-        gudtMeisai(int).intHAHOU = intHAHOU             '発注方法
-        gudtMeisai(int).intITAK = udtSYOHN.mintITAK     '委託区分
-        gudtMeisai(int).intTAXKUBN = udtSYOHN.mintSIRTAX
+        gudtMeisai(intRow).intLine = intMRow + 1           'Ｇ行数
+        gudtMeisai(intRow).intMKUBN = udtSYOHN.mintSETKUB  'セット区分
+        gudtMeisai(intRow).intBGYO = 0                     '部コード 行
+        gudtMeisai(intRow).lngTANTO = fncCheck_CInt(txtTanto.Text)           '担当者コード  
+        gudtMeisai(intRow).intMAKER = udtSYOHN.mintMAKER   'メーカー
+        gudtMeisai(intRow).intBUMON = udtSYOHN.mintBUMON   '部門コード
+        gudtMeisai(intRow).lngJAN = udtSYOHN.mlngCD        'JANコード
+        gudtMeisai(intRow).intHAHOU = intHAHOU             '発注方法
+        gudtMeisai(intRow).intITAK = udtSYOHN.mintITAK     '委託区分
+        gudtMeisai(intRow).intTAXKUBN = udtSYOHN.mintSIRTAX
 
         ' Case 0 treats the master cost as tax-exclusive and derives the inclusive price, case 1
         ' treats it as inclusive and derives the exclusive one, and case 2 uses it for both; any
         ' other value leaves the earlier unit prices in place.
-        Select Case gudtMeisai(int).intTAXKUBN
+        Select Case gudtMeisai(intRow).intTAXKUBN
             Case 0                                              '内税の場合 = 商品テーブルセット
-                gudtMeisai(int).decDKIN = udtSYOHN.mintGENKA      'マスター登録されている税抜金額
-                gudtMeisai(int).decDKINS = fncGet税込額(gudtMeisai(int).decDKIN, gint端数処理, gudtMeisai(int).intBUMON)
+                gudtMeisai(intRow).decDKIN = udtSYOHN.mintGENKA      'マスター登録されている税抜金額
+                gudtMeisai(intRow).decDKINS = fncGet税込額(gudtMeisai(intRow).decDKIN, gint端数処理, gudtMeisai(intRow).intBUMON)
                 ' 売価
-                gudtMeisai(int).decUKINN = udtSYOHN.mdecUKIN      ' 単価/税抜(丸めなし)
+                gudtMeisai(intRow).decUKINN = udtSYOHN.mdecUKIN      ' 単価/税抜(丸めなし)
             Case 1
-                gudtMeisai(int).decDKINS = udtSYOHN.mintGENKA      'マスター登録されている金額
-                gudtMeisai(int).decDKIN = fncGet税抜額(gudtMeisai(int).decDKINS, gint端数処理, gudtMeisai(int).intBUMON)
+                gudtMeisai(intRow).decDKINS = udtSYOHN.mintGENKA      'マスター登録されている金額
+                gudtMeisai(intRow).decDKIN = fncGet税抜額(gudtMeisai(intRow).decDKINS, gint端数処理, gudtMeisai(intRow).intBUMON)
                 ' 売価
-                gudtMeisai(int).decUKINN = udtSYOHN.mdecUKINS     ' 単価/税抜(丸めなし)
+                gudtMeisai(intRow).decUKINN = udtSYOHN.mdecUKINS     ' 単価/税抜(丸めなし)
             Case 2                                              '非課税の場合
-                gudtMeisai(int).decDKINS = udtSYOHN.mintGENKA      'マスター登録されている非課税金額
-                gudtMeisai(int).decDKIN = udtSYOHN.mintGENKA      'マスター登録されている非課税金額
+                gudtMeisai(intRow).decDKINS = udtSYOHN.mintGENKA      'マスター登録されている非課税金額
+                gudtMeisai(intRow).decDKIN = udtSYOHN.mintGENKA      'マスター登録されている非課税金額
                 ' 売価
-                gudtMeisai(int).decUKINN = udtSYOHN.mdecUKINS     ' 単価/税抜(丸めなし)
+                gudtMeisai(intRow).decUKINN = udtSYOHN.mdecUKINS     ' 単価/税抜(丸めなし)
         End Select
 
-        gudtMeisai(int).decUKIN = udtSYOHN.mdecUKIN        ' 単価/込み 丸め
-        gudtMeisai(int).decUKINS = udtSYOHN.mdecUKINS      ' 単価/込(丸めなし)
-        gudtMeisai(int).decDKINN = udtSYOHN.mintGENKA ' 単価/抜(丸めなし)
+        gudtMeisai(intRow).decUKIN = udtSYOHN.mdecUKIN        ' 単価/込み 丸め
+        gudtMeisai(intRow).decUKINS = udtSYOHN.mdecUKINS      ' 単価/込(丸めなし)
+        gudtMeisai(intRow).decDKINN = udtSYOHN.mintGENKA ' 単価/抜(丸めなし)
 
         ' Amounts are multiplied by decKOSU already stored in this entry; this sub never sets the
         ' quantity, so it must be set before the call or every total becomes 0.
-        gudtMeisai(int).decDKEIN = gudtMeisai(int).decDKINN * gudtMeisai(int).decKOSU 'show
-        gudtMeisai(int).decUKEIN = gudtMeisai(int).decUKINN * gudtMeisai(int).decKOSU 'show
+        gudtMeisai(intRow).decDKEIN = gudtMeisai(intRow).decDKINN * gudtMeisai(intRow).decKOSU 'show
+        gudtMeisai(intRow).decUKEIN = gudtMeisai(intRow).decUKINN * gudtMeisai(intRow).decKOSU 'show
 
-        gudtMeisai(int).decDKEI = gudtMeisai(int).decDKIN * gudtMeisai(int).decKOSU 'show 金額計
-        gudtMeisai(int).decDKEIS = gudtMeisai(int).decDKINS * gudtMeisai(int).decKOSU
+        gudtMeisai(intRow).decDKEI = gudtMeisai(intRow).decDKIN * gudtMeisai(intRow).decKOSU 'show 金額計
+        gudtMeisai(intRow).decDKEIS = gudtMeisai(intRow).decDKINS * gudtMeisai(intRow).decKOSU
 
-        gudtMeisai(int).decUKEI = gudtMeisai(int).decUKIN * gudtMeisai(int).decKOSU  'show
-        gudtMeisai(int).decUKEIS = gudtMeisai(int).decUKINS * gudtMeisai(int).decKOSU
+        gudtMeisai(intRow).decUKEI = gudtMeisai(intRow).decUKIN * gudtMeisai(intRow).decKOSU  'show
+        gudtMeisai(intRow).decUKEIS = gudtMeisai(intRow).decUKINS * gudtMeisai(intRow).decKOSU
 
         ' マスターより取得した商品情報
-        gudtMeisai(int).strHINBAN = udtSYOHN.mstrHINBAN    '品番
-        gudtMeisai(int).intCOLONO = udtSYOHN.mintCOLONO    '色コード
-        gudtMeisai(int).intSIZENO = udtSYOHN.mintSIZENO    'サイズ
-        gudtMeisai(int).intKISETU = udtSYOHN.mintKISETU    '季節
+        gudtMeisai(intRow).strHINBAN = udtSYOHN.mstrHINBAN    '品番
+        gudtMeisai(intRow).intCOLONO = udtSYOHN.mintCOLONO    '色コード
+        gudtMeisai(intRow).intSIZENO = udtSYOHN.mintSIZENO    'サイズ
+        gudtMeisai(intRow).intKISETU = udtSYOHN.mintKISETU    '季節
 
         ' Colour and size names are stored only when the select flag is 1; otherwise the grid
         ' looks them up from tables when it shows the line.
-        If gintColor_Select = 1 Then gudtMeisai(int).strCOLONAME = udtSYOHN.mstrCOLOR
-        If gintSize_Select = 1 Then gudtMeisai(int).strSIZENAME = udtSYOHN.mstrSSIZE
+        If gintColor_Select = 1 Then gudtMeisai(intRow).strCOLONAME = udtSYOHN.mstrCOLOR
+        If gintSize_Select = 1 Then gudtMeisai(intRow).strSIZENAME = udtSYOHN.mstrSSIZE
 
-        gudtMeisai(int).decKKEI = gudtMeisai(int).decDKEI    '原価計
-        gudtMeisai(int).decKKEIS = gudtMeisai(int).decDKEIS  '原価計
-        gudtMeisai(int).decKKEIN = gudtMeisai(int).decDKEIN  '在庫明細計
-        gudtMeisai(int).decPKEIN = 0                         '日計
-        gudtMeisai(int).intHDenp = 0                         '発注伝票番号
-        gudtMeisai(int).intJAN_Flag = 0                      'jan dataerror
-        gudtMeisai(int).intHINBAN_Flag = 0                   '品番 dataerror
-        gudtMeisai(int).intTAG_Flag = 0                      'Tag dataerror
+        gudtMeisai(intRow).decKKEI = gudtMeisai(intRow).decDKEI    '原価計
+        gudtMeisai(intRow).decKKEIS = gudtMeisai(intRow).decDKEIS  '原価計
+        gudtMeisai(intRow).decKKEIN = gudtMeisai(intRow).decDKEIN  '在庫明細計
+        gudtMeisai(intRow).decPKEIN = 0                         '日計
+        gudtMeisai(intRow).intHDenp = 0                         '発注伝票番号
+        gudtMeisai(intRow).intJAN_Flag = 0                      'jan dataerror
+        gudtMeisai(intRow).intHINBAN_Flag = 0                   '品番 dataerror
+        gudtMeisai(intRow).intTAG_Flag = 0                      'Tag dataerror
 
         ' Only entries with intGYO 0 have these fields reset; other entries keep their values.
-        If gudtMeisai(int).intGYO = 0 Then
-            gudtMeisai(int).intTOKUBAI = 0    '特売
-            gudtMeisai(int).intZKOSIN = 0     '在庫補正
-            gudtMeisai(int).intNDATE = 0      '入荷日
-            gudtMeisai(int).lngJan_Old = 0       '比較用 Old Jan
-            gudtMeisai(int).decZKOSU_Old = 0     '比較用 Old Kosu
-            gudtMeisai(int).decZDKEI_Old = 0     '比較用 Old 下代計
-            gudtMeisai(int).decZUKEI_Old = 0     '比較用 Old 上代計
+        If gudtMeisai(intRow).intGYO = 0 Then
+            gudtMeisai(intRow).intTOKUBAI = 0    '特売
+            gudtMeisai(intRow).intZKOSIN = 0     '在庫補正
+            gudtMeisai(intRow).intNDATE = 0      '入荷日
+            gudtMeisai(intRow).lngJan_Old = 0       '比較用 Old Jan
+            gudtMeisai(intRow).decZKOSU_Old = 0     '比較用 Old Kosu
+            gudtMeisai(intRow).decZDKEI_Old = 0     '比較用 Old 下代計
+            gudtMeisai(intRow).decZUKEI_Old = 0     '比較用 Old 上代計
         End If
 
     End Sub
 
     Private Sub subDisp_MeisaiArray(ByVal intMRow As Integer)
 
-        Dim int As Integer = intMRow + 1
+        Dim intRow As Integer = intMRow + 1
         ' Jan品番更新処理
 
-        mrsMEISAI(intMRow, "JAN").Value = gudtMeisai(int).lngJAN             ' ＪＡＮ
+        mrsMEISAI(intMRow, "JAN").Value = gudtMeisai(intRow).lngJAN             ' ＪＡＮ
 
-        mrsMEISAI(intMRow, "HINBAN_CD").Value = gudtMeisai(int).strHINBAN   '品番
-        mrsMEISAI(intMRow, "KOSU").Value = gudtMeisai(int).decKOSU           'Kosuu
+        mrsMEISAI(intMRow, "HINBAN_CD").Value = gudtMeisai(intRow).strHINBAN   '品番
+        mrsMEISAI(intMRow, "KOSU").Value = gudtMeisai(intRow).decKOSU           'Kosuu
 
-        mrsMEISAI(intMRow, "UKIN").Value = gudtMeisai(int).decUKINN         '売上単価
-        mrsMEISAI(intMRow, "UKEI").Value = gudtMeisai(int).decUKEIN         '売上金額
+        mrsMEISAI(intMRow, "UKIN").Value = gudtMeisai(intRow).decUKINN         '売上単価
+        mrsMEISAI(intMRow, "UKEI").Value = gudtMeisai(intRow).decUKEIN         '売上金額
 
         ' Cost columns are written only when gintIni下代表示 > 0; otherwise those cells are left as
         ' they are.
         If gintIni下代表示 > 0 Then
-            mrsMEISAI(intMRow, "DKIN").Value = gudtMeisai(int).decDKINN         '原価単価
-            mrsMEISAI(intMRow, "DKEI").Value = gudtMeisai(int).decDKEIN         '原価金額
+            mrsMEISAI(intMRow, "DKIN").Value = gudtMeisai(intRow).decDKINN         '原価単価
+            mrsMEISAI(intMRow, "DKEI").Value = gudtMeisai(intRow).decDKEIN         '原価金額
         End If
 
     End Sub
@@ -253,7 +253,7 @@ Partial Public Class frmSK0302
     Private Sub subTotal_Mrs(Optional ByVal blnDsp As Boolean = True)
 
         Dim intLoopCount As Integer             '処理行数
-        Dim int As Integer                  '処理行数
+        Dim intRow As Integer                  '処理行数
         Dim dec税区分_0_個数 As Decimal
         Dim dec税区分_0_原価 As Decimal
         Dim dec税区分_0_原価求入金額 As Decimal
@@ -282,31 +282,31 @@ Partial Public Class frmSK0302
         ' The last grid row is the empty entry row marked "*", so the loop stops one short of it;
         ' rows with a nonzero intchkDelete are left out of every total.
         For intLoopCount = 0 To mrsMEISAI.MaxMRows - 2
-            int = intLoopCount + 1
-            If gudtMeisai(int).intchkDelete = 0 Then
-                dec税区分_0_個数 = dec税区分_0_個数 + gudtMeisai(int).decKOSU
-                dec税区分_0_原価 = dec税区分_0_原価 + gudtMeisai(int).decDKEI
-                dec税区分_0_原価求入金額 = dec税区分_0_原価求入金額 + gudtMeisai(int).decDKEIS
+            intRow = intLoopCount + 1
+            If gudtMeisai(intRow).intchkDelete = 0 Then
+                dec税区分_0_個数 = dec税区分_0_個数 + gudtMeisai(intRow).decKOSU
+                dec税区分_0_原価 = dec税区分_0_原価 + gudtMeisai(intRow).decDKEI
+                dec税区分_0_原価求入金額 = dec税区分_0_原価求入金額 + gudtMeisai(intRow).decDKEIS
                 ' The footer cost and retail sum the same N fields that the grid shows, so the
                 ' grid and the footer agree.
-                dec税区分_0_原価_内税 = dec税区分_0_原価_内税 + gudtMeisai(int).decDKEIN
+                dec税区分_0_原価_内税 = dec税区分_0_原価_内税 + gudtMeisai(intRow).decDKEIN
 
-                dec税区分_0_売上 = dec税区分_0_売上 + gudtMeisai(int).decUKEI
-                dec税区分_0_売上求入金額 = dec税区分_0_売上求入金額 + gudtMeisai(int).decUKEIS
-                dec税区分_0_売上_内税 = dec税区分_0_売上_内税 + gudtMeisai(int).decUKEIN
+                dec税区分_0_売上 = dec税区分_0_売上 + gudtMeisai(intRow).decUKEI
+                dec税区分_0_売上求入金額 = dec税区分_0_売上求入金額 + gudtMeisai(intRow).decUKEIS
+                dec税区分_0_売上_内税 = dec税区分_0_売上_内税 + gudtMeisai(intRow).decUKEIN
 
                 ' A line whose tax kubun is not 0, 1 or 2 still counts in the totals but in none
                 ' of the tax bases.
-                Select Case gudtMeisai(int).intTAXKUBN
+                Select Case gudtMeisai(intRow).intTAXKUBN
                     Case 0 '消費税課税区分
-                        gudtGoukei.decSZEI_TAISYO_D = gudtGoukei.decSZEI_TAISYO_D + gudtMeisai(int).decDKEI
-                        gudtGoukei.decSZEI_TAISYO_U = gudtGoukei.decSZEI_TAISYO_U + gudtMeisai(int).decUKEI
+                        gudtGoukei.decSZEI_TAISYO_D = gudtGoukei.decSZEI_TAISYO_D + gudtMeisai(intRow).decDKEI
+                        gudtGoukei.decSZEI_TAISYO_U = gudtGoukei.decSZEI_TAISYO_U + gudtMeisai(intRow).decUKEI
                     Case 1
-                        gudtGoukei.decUZEI_TAISYO_D = gudtGoukei.decUZEI_TAISYO_D + gudtMeisai(int).decDKEI
-                        gudtGoukei.decUZEI_TAISYO_U = gudtGoukei.decUZEI_TAISYO_U + gudtMeisai(int).decUKEI
+                        gudtGoukei.decUZEI_TAISYO_D = gudtGoukei.decUZEI_TAISYO_D + gudtMeisai(intRow).decDKEI
+                        gudtGoukei.decUZEI_TAISYO_U = gudtGoukei.decUZEI_TAISYO_U + gudtMeisai(intRow).decUKEI
                     Case 2
-                        gudtGoukei.decHZEI_TAISYO_D = gudtGoukei.decHZEI_TAISYO_D + gudtMeisai(int).decDKEI
-                        gudtGoukei.decHZEI_TAISYO_U = gudtGoukei.decHZEI_TAISYO_U + gudtMeisai(int).decUKEI
+                        gudtGoukei.decHZEI_TAISYO_D = gudtGoukei.decHZEI_TAISYO_D + gudtMeisai(intRow).decDKEI
+                        gudtGoukei.decHZEI_TAISYO_U = gudtGoukei.decHZEI_TAISYO_U + gudtMeisai(intRow).decUKEI
                 End Select
             End If
         Next
@@ -432,12 +432,12 @@ Partial Public Class frmSK0302
         Dim intSaveRecord As Integer    ’レコード数
         Dim intLoopCount As Integer     ’ループカウント
         Dim udtW As New List(Of clsSITZ.ClsSITZ.Data_M)
-        Dim int As Integer
+        Dim intKUBN As Integer
 
         intSaveRecord = 0
         intLoopCount = 0
 
-        int = cboKUBUN.SelectedIndex + 2
+        intKUBN = cboKUBUN.SelectedIndex + 2
 
         gudtGoukei.intITAK = CInt(IIf(chkItaku.Checked, 1, 0))
         gudtGoukei.intDENPR = CInt(IIf(chkPrint.Checked, 1, 0))
@@ -454,15 +454,15 @@ Partial Public Class frmSK0302
         ' 2004/05/12 メモ追加
         gudtGoukei.strMEMO = Me.txtBiko.Text.TrimEnd
 
-        If int > 4 Then
-            int = int + 6
+        If intKUBN > 4 Then
+            intKUBN = intKUBN + 6
         End If
 
         With gobjSITZ
             With .mudtKey
                 .intS_DATE = fncCheck_CInt(Me.txtSDate.Text)
                 .intTENPO = fncCheck_CInt(Me.txtTenpo.Text)
-                .intKUBN = int
+                .intKUBN = intKUBN
                 .intSIIRE = fncCheck_CInt(Me.txtSiire.Text)
                 .intDDATE = fncCheck_CInt(Me.txtDDate.Text)                ' 伝票入力日付
                 .intDENP = fncCheck_CInt(Me.txtDenp.Text)
@@ -471,7 +471,7 @@ Partial Public Class frmSK0302
             ' 返品の個数は0にしておく
             For intLoopCount = 0 To mrsMEISAI.MaxMRows - 2
                 intSaveRecord = intLoopCount + 1
-                If int = 3 Then
+                If intKUBN = 3 Then
                     gudtMeisai(intSaveRecord).decKOSU = 0
                 End If
             Next
@@ -523,15 +523,15 @@ Partial Public Class frmSK0302
     ''' </summary>
     Private Function fncGet_1伝票(ByVal blnFullKey As Boolean) As Boolean
         '指定総括条件に合致する伝票を取得する
-        Dim lngCount As Integer
+        Dim intCount As Integer
         Dim strMsg As String = ""
 
         fncGet_1伝票 = False
-        lngCount = fncGetDenpCount(blnFullKey)
+        intCount = fncGetDenpCount(blnFullKey)
 
-        If lngCount < 0 Then strMsg = "伝票番号のチェック エラー。"
-        If lngCount = 0 Then strMsg = "この仕入伝票はありません。"
-        If lngCount > 1 Then strMsg = "この仕入伝票は複数あります。  F11 検索 で選択して下さい。"
+        If intCount < 0 Then strMsg = "伝票番号のチェック エラー。"
+        If intCount = 0 Then strMsg = "この仕入伝票はありません。"
+        If intCount > 1 Then strMsg = "この仕入伝票は複数あります。  F11 検索 で選択して下さい。"
 
         If strMsg <> "" Then
             strMsg = strMsg & vbCrLf & "     処理を中止します"
