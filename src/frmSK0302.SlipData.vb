@@ -431,7 +431,6 @@ Partial Public Class frmSK0302
         'ＤＢ処理 転送用配列の作成
         Dim intSaveRecord As Integer    ’レコード数
         Dim intLoopCount As Integer     ’ループカウント
-        Dim udtW As New List(Of clsSITZ.ClsSITZ.Data_M)
         Dim intKUBN As Integer
 
         intSaveRecord = 0
@@ -550,8 +549,6 @@ Partial Public Class frmSK0302
 
     Private Sub sub表示_1伝票()
 
-        Dim strWork As String = "" '一時保管用
-
         gintReadMax = gobjSITZ.mintM_Raed_Max
         ' Index 0 is unused and five spare slots follow the last line. CopyTo throws if mudtM has
         ' more than gintReadMax + 6 elements.
@@ -577,9 +574,7 @@ Partial Public Class frmSK0302
 
             .txtSiire.Text = gobjSITZ.mudtKey.intSIIRE.ToString
 
-            If fncGetSiireInfo(gobjSITZ.mudtKey.intSIIRE) = False Then
-                strWork = "ブランド情報 なし"
-            End If
+            Call fncGetSiireInfo(gobjSITZ.mudtKey.intSIIRE)
 
         End With
 
