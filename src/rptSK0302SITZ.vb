@@ -344,11 +344,11 @@ Public Class rptSK0302SITZ
     End Sub
 
     ''' <summary>
-    ''' This runs on the Format event despite its name, so the title is set before the header is
-    ''' laid out. Each KUBN code picks its own slip title, and any code other than 1–4, 11 or 12
-    ''' prints the unknown-type title.
+    ''' This runs on the Format event, so the title is set before the header is laid out. Each
+    ''' KUBN code picks its own slip title, and any code other than 1–4, 11 or 12 prints the
+    ''' unknown-type title.
     ''' </summary>
-    Private Sub GroupHeader1_BeforePrint(ByVal sender As Object, ByVal e As System.EventArgs) Handles GroupHeader1.Format
+    Private Sub GroupHeader1_Format(ByVal sender As Object, ByVal e As System.EventArgs) Handles GroupHeader1.Format
         '区分
         Select Case fncCheck_CInt(Me.txtKUBN.Text)
             Case 1 '仕入
