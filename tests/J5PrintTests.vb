@@ -122,4 +122,22 @@ Public Class J5PrintTests
         Assert.Equal(1, CInt(fncScalar("SELECT DENPR FROM SITZT WHERE DENP = 51")))
     End Sub
 
+    <Fact>
+    Public Sub 一度の起動で二度目のF9の印刷もその伝票を印刷済にする()
+        Dim lstPages As New List(Of String)
+        subSlip(2, 50, 1, 4901234000018)
+        subRunUI(Sub()
+                     Dim frm = fncStartForm()
+                     subAnswer(fncViewer(lstPages, True))
+                     subInput(frm.txtTenpo, "1")
+                     subFkey(frm, 9)
+                     subSlip(2, 51, 1, 4901234000032)
+                     subInput(frm.txtTenpo, "1")
+                     subFkey(frm, 9)
+                 End Sub)
+        Assert.Equal(2, lstPages.Count)
+        Assert.Contains("伝票番号 51 ", lstPages(1))
+        Assert.Equal(0, CInt(fncScalar("SELECT DENPR FROM SITZT WHERE DENP = 51")))
+    End Sub
+
 End Class

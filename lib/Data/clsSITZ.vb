@@ -215,7 +215,7 @@ Namespace clsSITZ
         ' ==========================================================================================
         Public Function FncSITZ_Update_DENPR(ByVal intDENPR As Integer) As Boolean
             Return fncTran(Function(tran)
-                               For Each r As DataRow In mdtbLast.DefaultView.ToTable(True, "KUBN", "TENPO", "DDATE", "DENP").Rows
+                               For Each r As DataRow In New DataView(mdtbLast).ToTable(True, "KUBN", "TENPO", "DDATE", "DENP").Rows
                                    Dim cmd As New OracleCommand("UPDATE SITZT SET DENPR = :DENPR WHERE KAISYA = :KAISYA AND KUBN = :KUBN" & _
                                        " AND TENPO = :TENPO AND DDATE = :DDATE AND DENP = :DENP AND DELDATE = 0", mcnnMate, tran)
                                    subAddParam(cmd, "DENPR,KAISYA,KUBN,TENPO,DDATE,DENP", New Object() {intDENPR, mintKaisya, r("KUBN"), r("TENPO"), r("DDATE"), r("DENP")})
